@@ -1,0 +1,18 @@
+Friend Class OrdenPorGeneracionQuery
+    Implements IOrdenPorGeneracionQuery
+
+    Private ReadOnly _repository As OrdenPorGeneracionRepository
+
+    Friend Sub New(repository As OrdenPorGeneracionRepository)
+        Me._repository = repository
+    End Sub
+
+    ''' <summary>
+    ''' Implements RegresaOrdenXGeneracion under a different name. The repository's integer result
+    ''' is discarded.
+    ''' </summary>
+    Friend Sub ActualizaOrdenPorGeneracion(carrera As String, generacion As Short) Implements IOrdenPorGeneracionQuery.RegresaOrdenXGeneracion
+        _repository.ActualizaOrdenPorGeneracionBD(carrera, generacion)
+    End Sub
+
+End Class
