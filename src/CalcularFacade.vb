@@ -147,7 +147,7 @@ Public Class CalcularFacade
                                                                     alumno.PlanEstudio.Plan,
                                                                     alumno.Promedios,
                                                                     alumno.Estatus,
-                                                                    Nothing),
+                                                                    e),
                                Sub(progreso) RaiseEvent ProgresoAlumnosDatos(progreso))
         _actualizaMateriasPendientesService.Actualizar(lAlumnos)
 
@@ -209,7 +209,7 @@ Public Class CalcularFacade
                                                                             alumno.PlanEstudio.Carrera,
                                                                             alumno.PlanEstudio.Plan,
                                                                             alumno.Promedios,
-                                                                            Nothing),
+                                                                            e),
                                Sub(progreso) RaiseEvent ProgresoAlumnosPromedio(progreso))
 
     End Sub
@@ -231,7 +231,7 @@ Public Class CalcularFacade
                                                                             alumno.PlanEstudio.Carrera,
                                                                             alumno.PlanEstudio.Plan,
                                                                             alumno.Promedios,
-                                                                            Nothing),
+                                                                            e),
                                Sub(progreso) RaiseEvent ProgresoAlumnosPromedio(progreso))
 
     End Sub
@@ -283,7 +283,7 @@ Public Class CalcularFacade
                                                                             alumno.PlanEstudio.Carrera,
                                                                             alumno.PlanEstudio.Plan,
                                                                             alumno.Promedios,
-                                                                            Nothing),
+                                                                            e),
                                Sub(progreso) RaiseEvent ProgresoAlumnosPromedio(progreso))
 
     End Sub
@@ -304,7 +304,7 @@ Public Class CalcularFacade
                                                                             alumno.PlanEstudio.Carrera,
                                                                             alumno.PlanEstudio.Plan,
                                                                             alumno.Promedios,
-                                                                            Nothing),
+                                                                            e),
                                Sub(progreso) RaiseEvent ProgresoAlumnosPromedio(progreso))
 
     End Sub

@@ -86,6 +86,15 @@ Friend Interface IActualizaMateriasPendientesService
     Sub Actualizar(alumnos As Alumno)
 End Interface
 
+''' <summary>
+''' A student's subject, from the kardex or enrolled, in one cycle and period.
+''' </summary>
+Friend Interface IMateriaAlumno
+    ReadOnly Property ClaveMateriaPlan As Integer
+    ReadOnly Property Ciclo As String
+    ReadOnly Property Periodo As String
+End Interface
+
 Friend Interface IGeneradorArchivoService
     ''' <summary>
     ''' The shown implementation ignores an empty key.
