@@ -65,14 +65,13 @@ Namespace SqlHelper
         End Function
 
         Private Shared Function ComoTexto(valor As Object) As Object
-            If valor Is Nothing OrElse TypeOf valor Is DBNull Then
+            If valor Is Nothing Then
                 Return DBNull.Value
             End If
             If TypeOf valor Is DataTable Then
                 Dim tabla = DirectCast(valor, DataTable)
                 Dim filas = From fila In tabla.Rows.Cast(Of DataRow)()
-                            Select tabla.Columns.Cast(Of DataColumn)().ToDictionary(Function(c) c.ColumnName,
-                                                                                    Function(c) If(fila.IsNull(c), Nothing, fila(c)))
+                            Select tabla.Columns.Cast(Of DataColumn)().ToDictionary(Function(c) c.ColumnName, Function(c) fila(c))
                 Return JsonSerializer.Serialize(filas.ToList())
             End If
             Return Convert.ToString(valor, CultureInfo.InvariantCulture)
