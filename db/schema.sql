@@ -13,6 +13,8 @@ CREATE TABLE Alumnos (
     periodo_ultima_inscripcion text
 );
 
+CREATE TABLE Carreras (clave_carrera text PRIMARY KEY, nombre text NOT NULL);
+
 CREATE TABLE PlanesEstudios (
     clave_carrera text,
     clave_plan_estudios smallint,
@@ -119,10 +121,11 @@ CREATE TABLE MateriasPendientes (
 -- Alumnos de la facultad con su carrera, plan y generación.
 CREATE VIEW AlumnosCalculo AS
 SELECT a.*, ac.clave_carrera, ac.clave_plan_estudios, ac.clave_area_especializacion, ac.generacion,
-       p.clave_grado, p.tipo_periodo
+       p.clave_grado, p.tipo_periodo, c.nombre AS nombre_carrera
 FROM Alumnos a
 JOIN AlumnosCarreras ac USING (clave_unica)
-JOIN PlanesEstudios p USING (clave_carrera, clave_plan_estudios);
+JOIN PlanesEstudios p USING (clave_carrera, clave_plan_estudios)
+LEFT JOIN Carreras c USING (clave_carrera);
 
 CREATE VIEW KardexCalculo AS
 SELECT k.*, ac.generacion

@@ -18,6 +18,8 @@ Friend Class AlumnoDTO
     Public Property TipoIngreso() As Integer
     <MapFromAttribute("clave_carrera")>
     Public Property ClaveCarrera() As String
+    <MapFromAttribute("nombre_carrera")>
+    Public Property NombreCarrera() As String
     <MapFromAttribute("clave_plan_estudios")>
     Public Property Plan() As Short
     <MapFromAttribute("clave_grado")>

@@ -5,7 +5,7 @@ Friend NotInheritable Class AlumnoMappingProfile
     ''' </summary>
     Public Shared Function Map(dto As AlumnoDTO) As Alumno
 
-        Dim carrera = New Carrera(dto.ClaveCarrera, dto.Nombre)
+        Dim carrera = New Carrera(dto.ClaveCarrera, dto.NombreCarrera)
 
         Dim planEstudio = New PlanEstudio(dto.Plan, carrera, dto.ClaveGrado, dto.AreaEspecializacion,
                                           dto.TipoPeriodo)

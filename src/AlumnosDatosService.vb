@@ -72,9 +72,11 @@ Friend Class AlumnosDatosService
         ' Career "888" skips every calculation, but its status is still updated below.
         If alumno.PlanEstudio.Carrera.Clave <> "888" Then
             CargarInformacionAvance(alumno, lMateriasPlan)
-            ' The main record is inserted first. The cycle and period averages that follow
-            ' insert their own rows, and their return values are not used.
-            RecorridoMateriasPlanEstudios(alumno, cicloEscolar, lMateriasPlan, True)
+            ' The main record is inserted first. If it is not saved, the student fails here and
+            ' neither the averages nor the status are stored.
+            If Not RecorridoMateriasPlanEstudios(alumno, cicloEscolar, lMateriasPlan, True) Then
+                Throw New ErrorCalculoAlumnoException(alumno.ClaveUnica, "No se pudieron guardar los datos de facultad del alumno.")
+            End If
             HayQueCalcularPromedioCiclo(alumno, lMateriasPlan, cicloEscolar)
             HayQueCalcularPromedioPeriodo(alumno, lMateriasPlan, cicloEscolar, True)
         End If

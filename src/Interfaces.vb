@@ -42,8 +42,7 @@ End Interface
 
 Friend Interface IOrdenPorGeneracionService
     ''' <summary>
-    ''' Although generacion is optional, the shown implementation reads generacion.Value, so
-    ''' callers must supply it.
+    ''' An omitted generacion is passed on as 0, which means every generation.
     ''' </summary>
     Sub AsignarOrden(carrera As String, Optional generacion As Nullable(Of Int16) = Nothing)
 End Interface

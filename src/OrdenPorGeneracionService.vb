@@ -9,9 +9,8 @@ Friend Class OrdenPorGeneracionService
     Friend Sub AsignarOrden(carrera As String, Optional generacion As Nullable(Of Int16) = Nothing) Implements IOrdenPorGeneracionService.AsignarOrden
 
         Try
-            ' generacion must have a value. When it is omitted, .Value throws and the call
-            ' fails with the wrapped message.
-            _query.RegresaOrdenXGeneracion(carrera, generacion.Value)
+            ' An omitted generacion is sent as 0, which orders every generation of the career.
+            _query.RegresaOrdenXGeneracion(carrera, generacion.GetValueOrDefault())
         Catch ex As Exception
             Throw New Exception($"No se pudo actualizar el orden por generación. {ex.Message}")
         End Try

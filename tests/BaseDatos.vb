@@ -18,12 +18,13 @@ Friend Module BaseDatos
     End Function
 
     ''' <summary>
-    ''' Vacía la base y deja un plan de la carrera 001 (tipo de periodo 6) sin materias.
+    ''' Vacía la base y deja la carrera 001 con un plan (tipo de periodo 6) sin materias.
     ''' </summary>
     Friend Sub Limpia()
-        Consulta("TRUNCATE Facultad, Alumnos, PlanesEstudios, AlumnosCarreras, MateriasPlan, Kardex, Inscripciones,
+        Consulta("TRUNCATE Facultad, Alumnos, Carreras, PlanesEstudios, AlumnosCarreras, MateriasPlan, Kardex, Inscripciones,
                   AlumnosDatosFacultad, PromediosXPeriodo, PromedioCicloEscolar, MateriasPendientes")
         Consulta("INSERT INTO Facultad VALUES (@p0)", False)
+        Consulta("INSERT INTO Carreras VALUES (@p0, @p1)", Carrera, "Arquitectura")
         Consulta("INSERT INTO PlanesEstudios VALUES (@p0, @p1, @p2, @p3)", Carrera, 2020, "L", 6)
     End Sub
 

@@ -13,6 +13,7 @@ Public Class TrabajosTests
         facade.CalculaDatosFacultad(Ciclo("S2"))
 
         Assert.Equal({1L, 2L, 3L}, avances.Select(Function(r) r.ClaveUnica))
+        Assert.Equal("Arquitectura", avances(0).Carrera.Nombre)
         Assert.Equal(Actualiza_Inscritos.Enumeradores.ESTATUSS.INSCRITO, avances(0).Estatus)
         Assert.Equal(Actualiza_Inscritos.Enumeradores.ESTATUSS.NO_INSCRITO, avances(1).Estatus)
         Assert.Null(avances(1).MensajeError)
@@ -42,6 +43,8 @@ Public Class TrabajosTests
         Assert.Equal(7.66, avances.Single().Promedios.General.Resultado)
         Assert.Equal("3N 5N", Pendientes(2))
         Assert.Equal("", Pendientes(1))
+        facade.CalculaDatosFacultad(3, Ciclo("S2"))
+        Assert.Contains("registros inválidos", avances.Last().MensajeError)
 
         Dim resultado = facade.CalculaDatosFacultad(1, Carrera, 2020, 2022, 0, Ciclo("S2"))
         Assert.Equal({7.5, 6}, {resultado.Promedios.General.Resultado, resultado.Promedios.Inscripcion.Resultado})
