@@ -35,7 +35,7 @@ Friend Class ActualizaMateriasPendientesService
     Friend Sub Actualizar(alumno As Alumno)
         Dim dt = CrearTabla()
 
-        LLenarTabla(alumno, dt)
+        LlenarTabla(alumno, dt)
 
         _query.ActualizarMateriasPendientes(dt)
     End Sub

@@ -57,7 +57,7 @@ Friend Class Alumno
 
     Public Property PeriodoUltimaInscripcion As String
 
-#Region "COSNTRUCTOR"
+#Region "CONSTRUCTOR"
 
     Public Sub New(ByVal claveUnica As Long, ByVal nombre As String, ByVal generacion As Integer,
                    ByVal registroPortal As Boolean, ByVal tipoIngreso As Integer, ByVal planEstudio As PlanEstudio,

@@ -285,7 +285,7 @@ Friend Class AlumnosDatosRepository
 
     End Function
 
-    Friend Function ObternerAlumnosConInscripcionBD() As DataTable
+    Friend Function ObtenerAlumnosConInscripcionBD() As DataTable
 
         Dim consulta As String
 

@@ -41,7 +41,7 @@ Public Module Enumeradores
     ''' These are fixed codes and 8 is not used. New members must not renumber the existing ones.
     ''' </summary>
     Friend Enum TIPOSMATERIAS
-        OBLIGATORIAA = 1
+        OBLIGATORIA = 1
         OPTATIVA = 2
         COND_TALLER = 3
         ELECT_COMP = 4

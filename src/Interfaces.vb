@@ -37,7 +37,7 @@ Friend Interface IOrdenPorGeneracionQuery
     ''' <summary>
     ''' generacion is required here, while AsignarOrden declares it optional.
     ''' </summary>
-    Sub RegresaOrdenXGeneracion(carrera As String, generacion As Int16)
+    Sub ActualizaOrdenPorGeneracion(carrera As String, generacion As Int16)
 End Interface
 
 Friend Interface IOrdenPorGeneracionService
@@ -71,18 +71,17 @@ Friend Interface IAlumnosDatosService
     ''' </summary>
     Sub CalculaDatosfacultad(ByRef alumno As CalcularAlumnosDatosFacultad.Alumno, lMateriasPlan As HashSet(Of MateriaPlan), cicloEscolar As CicloEscolar)
     ''' <summary>
-    ''' modoCalulo takes the MODO_CALCULO values NORMAL, POR_CICLO or POR_PERIODO.
+    ''' modoCalculo takes the MODO_CALCULO values NORMAL, POR_CICLO or POR_PERIODO.
     ''' </summary>
-    Sub CalculaPromedio(alumno As Alumno, lMateriasPlan As HashSet(Of MateriaPlan), cicloEscolar As CicloEscolar, modoCalulo As Enumeradores.MODO_CALCULO, insertar As Boolean)
+    Sub CalculaPromedio(alumno As Alumno, lMateriasPlan As HashSet(Of MateriaPlan), cicloEscolar As CicloEscolar, modoCalculo As Enumeradores.MODO_CALCULO, insertar As Boolean)
 End Interface
 
 Friend Interface IActualizaMateriasPendientesService
     ''' <summary>
-    ''' There are two overloads, one for a list and one for a single student. The single-student
-    ''' parameter is still named alumnos.
+    ''' There are two overloads, one for a list and one for a single student.
     ''' </summary>
     Sub Actualizar(alumnos As List(Of Alumno))
-    Sub Actualizar(alumnos As Alumno)
+    Sub Actualizar(alumno As Alumno)
 End Interface
 
 ''' <summary>

@@ -8,10 +8,9 @@ Friend Class OrdenPorGeneracionQuery
     End Sub
 
     ''' <summary>
-    ''' Implements RegresaOrdenXGeneracion under a different name. The repository's integer result
-    ''' is discarded.
+    ''' The repository's integer result is discarded.
     ''' </summary>
-    Friend Sub ActualizaOrdenPorGeneracion(carrera As String, generacion As Short) Implements IOrdenPorGeneracionQuery.RegresaOrdenXGeneracion
+    Friend Sub ActualizaOrdenPorGeneracion(carrera As String, generacion As Short) Implements IOrdenPorGeneracionQuery.ActualizaOrdenPorGeneracion
         _repository.ActualizaOrdenPorGeneracionBD(carrera, generacion)
     End Sub
 

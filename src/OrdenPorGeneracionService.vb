@@ -10,7 +10,7 @@ Friend Class OrdenPorGeneracionService
 
         Try
             ' An omitted generacion is sent as 0, which orders every generation of the career.
-            _query.RegresaOrdenXGeneracion(carrera, generacion.GetValueOrDefault())
+            _query.ActualizaOrdenPorGeneracion(carrera, generacion.GetValueOrDefault())
         Catch ex As Exception
             Throw New Exception($"No se pudo actualizar el orden por generación. {ex.Message}")
         End Try
