@@ -70,7 +70,7 @@ Friend Class AlumnosDatosService
     Friend Sub CalculaDatosfacultad(ByRef alumno As Alumno, lMateriasPlan As HashSet(Of MateriaPlan), cicloEscolar As CicloEscolar) Implements IAlumnosDatosService.CalculaDatosfacultad
 
         ' Career "888" skips every calculation, but its status is still updated below.
-        If alumno.PlanEstudio.Carrera.Clave <> "888" Then
+        If alumno.PlanEstudio.Carrera.Clave <> Enumeradores.MOVILIDAD Then
             CargarInformacionAvance(alumno, lMateriasPlan)
             ' The main record is inserted first. If it is not saved, the student fails here and
             ' neither the averages nor the status are stored.
@@ -116,7 +116,7 @@ Friend Class AlumnosDatosService
                                modoCalculo As Enumeradores.MODO_CALCULO, insertar As Boolean) Implements IAlumnosDatosService.CalculaPromedio
 
         ' Career "888" gets no average.
-        If alumno.PlanEstudio.Carrera.Clave = "888" Then Return
+        If alumno.PlanEstudio.Carrera.Clave = Enumeradores.MOVILIDAD Then Return
         CargarInformacionAvance(alumno, lMateriasPlan)
         RecorridoMateriasPlanEstudiosCicloOPeriodo(alumno, cicloEscolar, lMateriasPlan, insertar, modoCalculo)
 
@@ -146,7 +146,7 @@ Friend Class AlumnosDatosService
         'para quienes nos se le calculó su promedio. En Rectoría se está validando que sea 
         'facultad=009 carrera=001 y el tipo de ciclo sea igual a seis, pero cuando se calculan los promedios
         'se está validando el plan del alumno (Ambos)
-        If _facultad = "009" AndAlso Alumno.PlanEstudio.Carrera.Clave = "001" AndAlso
+        If _facultad = Enumeradores.MEDICINA AndAlso Alumno.PlanEstudio.Carrera.Clave = "001" AndAlso
             Alumno.PlanEstudio.TipoPeriodo = 6 Then
             ' For faculty 009, career 001 with period type 6, the lowest level n becomes 2n -
             ' 1. For example, level 3 becomes 5 and level 1 stays 1. With no kardex subjects,
@@ -234,7 +234,7 @@ Friend Class AlumnosDatosService
 
     Private Sub ActualizarPromedioInscripcion(alumno As Alumno, materiaPlan As MateriaPlan, lCalificaciones As List(Of MateriaKardex), ByRef promediosAlumno As PromediosAlumno)
 
-        If _facultad = "015" Then
+        If _facultad = Enumeradores.HABITAT Then
             For Each cal In lCalificaciones
                 ' Faculty 015 averages every numeric or letter record, including failed
                 ' attempts, not just the final grade.
@@ -326,7 +326,7 @@ Friend Class AlumnosDatosService
 
         ' This runs after all subjects are walked, so it overrides the inscription average set
         ' during the walk.
-        If _facultad = "020" Then
+        If _facultad = Enumeradores.DERECHO Then
             PromedioDeInscripcionDerecho(alumno, lMateriasPlan, promediosAlumno)
         End If
 
@@ -437,7 +437,7 @@ Friend Class AlumnosDatosService
     Private Sub IncrementaExamenes(lCalificaciones As List(Of MateriaKardex), obligatoria As Boolean, ByRef numExamenes As ExamenesAlumno)
         For Each Examen In lCalificaciones
             ' Type 4, or type 1 at opportunity 3 or later, counts only as a regularization.
-            Dim esRegularizacion = Examen.ClaveTipoExamen = 4 OrElse (Examen.ClaveTipoExamen = 1 AndAlso Examen.NumeroOportunidad >= 3)
+            Dim esRegularizacion = Examen.ClaveTipoExamen = Enumeradores.TEXAMEN.REGU OrElse (Examen.ClaveTipoExamen = Enumeradores.TEXAMEN.ORDINARIO AndAlso Examen.NumeroOportunidad >= 3)
             If esRegularizacion Then
                 numExamenes.regularizaciones += 1
                 If obligatoria Then
@@ -450,17 +450,17 @@ Friend Class AlumnosDatosService
             If Examen.NumeroOportunidad < 3 Then
                 Select Case Examen.ClaveTipoExamen
                     'Ordinarios
-                    Case 1
+                    Case Enumeradores.TEXAMEN.ORDINARIO
                         numExamenes.ordinarios += 1
                         If obligatoria Then
                             numExamenes.ordinariosObligatorios += 1
                         End If
-                    Case 2
+                    Case Enumeradores.TEXAMEN.EXTRA
                         numExamenes.extraOrdinarios += 1
                         If obligatoria Then
                             numExamenes.extraordinariosObligatorios += 1
                         End If
-                    Case 3 'Titulos
+                    Case Enumeradores.TEXAMEN.TITULO 'Titulos
                         numExamenes.titulos += 1
                         If obligatoria Then
                             numExamenes.titulosObligatorios += 1
@@ -491,9 +491,9 @@ Friend Class AlumnosDatosService
                 ' Faculties 015 and 020 list only failed subjects here. Other faculties list
                 ' only mandatory subjects never taken, because both flags cannot be true at
                 ' once. Faculty 009 never adds to this list.
-                If pendienteReprobada AndAlso {"015", "020"}.Contains(_facultad) Then
+                If pendienteReprobada AndAlso {Enumeradores.HABITAT, Enumeradores.DERECHO}.Contains(_facultad) Then
                     alumno.ConteoMaterias.pendientesReprobadas.Add(materiaPlan.ClaveMateria)
-                ElseIf pendienteSinInscripcion AndAlso Not {"015", "020", "009"}.Contains(_facultad) Then
+                ElseIf pendienteSinInscripcion AndAlso Not {Enumeradores.HABITAT, Enumeradores.DERECHO, Enumeradores.MEDICINA}.Contains(_facultad) Then
                     alumno.ConteoMaterias.pendientesReprobadas.Add(materiaPlan.ClaveMateria)
                 End If
             End If
