@@ -21,9 +21,7 @@ Friend Class ActualizaInscritosService
 
             ' CShort throws OverflowException for plan, generation or area values outside the
             ' Short range. That exception is caught below like any other failure.
-            Dim resultadoest = estatusAsFac.ActualizaEstadoAlumnos(CStr(alumno.ClaveUnica), alumno.PlanEstudio.Carrera.Clave, CShort(alumno.PlanEstudio.Plan), CShort(alumno.Generacion), CShort(alumno.PlanEstudio.AreaEspecializacion), cicloEscolar)
-            '
-            Return resultadoest.NuevoEstatus
+            Return estatusAsFac.ActualizaEstadoAlumnos(CStr(alumno.ClaveUnica), alumno.PlanEstudio.Carrera.Clave, CShort(alumno.PlanEstudio.Plan), CShort(alumno.Generacion), CShort(alumno.PlanEstudio.AreaEspecializacion), cicloEscolar).NuevoEstatus
 
         Catch ex As Exception
             ' Every failure reaches the caller as ErrorCalculoAlumnoException with the student's

@@ -13,9 +13,7 @@ Friend Class ActualizaMateriasPendientesQuery
     ''' </summary>
     Friend Function ActualizarMateriasPendientes(dt As DataTable) As Boolean Implements IActualizaMateriasPendientesQuery.ActualizarMateriasPendientes
         '
-        Dim resultado = _repository.ActualizarMateriasPendientesBD(dt)
-        '
-        Return resultado = 1
+        Return _repository.ActualizarMateriasPendientesBD(dt) = 1
         '
     End Function
 

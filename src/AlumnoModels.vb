@@ -52,7 +52,7 @@ Friend Class MateriaKardex
     Friend ReadOnly Property Periodo As String Implements IMateriaAlumno.Periodo
     Friend ReadOnly Property RpeProfesor As Integer
     Friend ReadOnly Property ClaveTipoExamen As Short
-    Friend ReadOnly Property _calificacion As String
+    Friend ReadOnly _calificacion As String
     Friend ReadOnly Property FechaActa As Date
     Friend ReadOnly Property EstadoMateria As String
     Friend ReadOnly Property NumeroOportunidad As Short

@@ -40,9 +40,7 @@ Friend Class AlumnosDatosQuery
         Dim kardexPorAlumno As Dictionary(Of AlumnoKey, List(Of MateriaKardexDTO)) = AgruparKardex(dtKardex)
         Dim inscripcionesPorAlumno As Dictionary(Of AlumnoKey, List(Of MateriaInscritaDTO)) = AgruparInscripciones(dtInscripciones)
 
-        Dim alumnosFinal As List(Of Alumno) = ConstruirAlumnos(alumnosDTO, kardexPorAlumno, inscripcionesPorAlumno)
-
-        Return alumnosFinal
+        Return ConstruirAlumnos(alumnosDTO, kardexPorAlumno, inscripcionesPorAlumno)
 
     End Function
 
@@ -93,10 +91,9 @@ Friend Class AlumnosDatosQuery
         dt = _repository.GetInfoPlanEstudios(claveUnica, carrera, plan, generacion, areaEspecializacion, cicloEscolar)
 
         Dim dto = MiniMapper.MapList(Of MateriaPlanDTO)(dt)
-        Dim alumnosFinal = MateriaPlanMappingProfile.MapList(dto)
 
         ' The HashSet drops subjects that MateriaPlan treats as equal.
-        Return New HashSet(Of MateriaPlan)(alumnosFinal)
+        Return New HashSet(Of MateriaPlan)(MateriaPlanMappingProfile.MapList(dto))
 
     End Function
 

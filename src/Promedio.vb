@@ -4,11 +4,11 @@
 ''' </summary>
 Public Class Promedio
 
-    Private Property _suma As Double = 0
+    Private _suma As Double = 0
     ''' <summary>
     ''' Short counter, so more than 32767 calls to Add overflow.
     ''' </summary>
-    Friend Property _conteo As Short = 0
+    Friend _conteo As Short = 0
 
     Friend ReadOnly Property Suma As Double
         Get
