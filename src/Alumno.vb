@@ -23,10 +23,10 @@ Friend Class Alumno
     '--------------------------------------
     Friend Property NivelActual As Short
 
-    '-Nivel de la generacion.
+    '-Nivel de la materia mas baja o inferior.
     Friend Property NivelMateriaMasBaja As Short
 
-    '-Nivel de la materia mas baja o inferior.
+    '-Nivel de la generacion.
     Friend Property NivelGeneracion As Short
     '--------------------------------------
     Friend Property Condicion As String

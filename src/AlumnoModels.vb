@@ -124,13 +124,13 @@ Friend Class MateriaPlan
         End Get
     End Property
 
-    Public ReadOnly Property EsServicioSocial
+    Public ReadOnly Property EsServicioSocial As Boolean
         Get
             ' Needs both area 5 and department 11.
             Return ClaveArea = 5 And ClaveDepartamento = 11
         End Get
     End Property
-    Public ReadOnly Property EsTaller
+    Public ReadOnly Property EsTaller As Boolean
         Get
             Return ClaveArea=0
         End Get

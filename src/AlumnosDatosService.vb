@@ -318,7 +318,7 @@ Friend Class AlumnosDatosService
     Private Function RecorridoMateriasPlanEstudios(alumno As Alumno,
                                                    cicloEscolar As CicloEscolar,
                                                    lMateriasPlan As HashSet(Of MateriaPlan),
-                                     calcularPromedioActual As Boolean)
+                                     calcularPromedioActual As Boolean) As Boolean
 
         Dim promediosAlumno = New PromediosAlumno()
         CalcularDatosPromedio(alumno, cicloEscolar, lMateriasPlan,

@@ -95,7 +95,7 @@ End Interface
 
 Friend Interface IGeneradorArchivoService
     ''' <summary>
-    ''' The shown implementation ignores an empty key.
+    ''' GeneradorArchivoService ignores an empty key.
     ''' </summary>
     Sub InsertarEnArchivoDeTexto(claveUnica As String)
 End Interface
